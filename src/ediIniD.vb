@@ -7,22 +7,26 @@ Public Class ediIniD
     Private m_strIniFileName As String
 
     Public Declare Function WritePrivateProfileString Lib "KERNEL32.DLL" Alias _
-        "WritePrivateProfileStringA" (ByVal lpAppName As String, ByVal lpKeyName As String, _
-        ByVal lpString As String, ByVal lpFileName As String) As Integer
+        "WritePrivateProfileStringA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
 	''' <summary>
-	''' The ANSI ("A") entry points are used, and each ByVal String is a buffer that the API fills
+	''' The ANSI ("A") entry points are used; each ByVal String without MarshalAs is a buffer that the API fills
 	''' in place.
 	''' </summary>
 	Public Declare Function GetPrivateProfileString Lib "KERNEL32.DLL" Alias _
-		"GetPrivateProfileStringA" (ByVal lpAppName As String, ByVal lpKeyName As String, _
-		ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, _
-		ByVal lpFileName As String) As Integer
+		"GetPrivateProfileStringA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String, _
+		<MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, _
+		<MarshalAs(UnmanagedType.LPStr)> ByVal lpDefault As String, ByVal lpReturnedString As String, _
+		ByVal nSize As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
     Public Declare Function GetPrivateProfileSection Lib "KERNEL32.DLL" Alias _
-        "GetPrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpReturnedString As String, _
-        ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+        "GetPrivateProfileSectionA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String, _
+        ByVal lpReturnedString As String, ByVal nSize As Integer, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
     Public Declare Function GetPrivateProfileSectionNames Lib "KERNEL32.DLL" Alias _
         "GetPrivateProfileSectionNamesA" (ByVal lpszReturnBuffer As String, ByVal nSize As Integer, _
-        ByVal lpFileName As String) As Integer
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
 
     Public Sub New(ByVal strIniFileName As String)
         m_strIniFileName = strIniFileName
