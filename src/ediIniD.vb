@@ -41,7 +41,7 @@ Public Class ediIniD
             ' Lists that don't fit in 1024 characters come back truncated.
             strBuffer = Space(1024)
             GetPrivateProfileSectionNames(strBuffer, Len(strBuffer), m_strIniFileName)
-            strArray = strBuffer.Split(System.DBNull.Value.ToString())
+            strArray = strBuffer.Split(Chr(0))
         Catch ex As Exception
             MsgBox("値の取得に失敗しました。", MsgBoxStyle.Critical, mcst_strProgramName)
         End Try
@@ -59,7 +59,7 @@ Public Class ediIniD
             strBuffer = Space(1024)
             ' Each element is a whole "key=value" line, not just the key name.
             GetPrivateProfileSection(strSectionName, strBuffer, Len(strBuffer), m_strIniFileName)
-            strArray = strBuffer.Split(System.DBNull.Value.ToString())
+            strArray = strBuffer.Split(Chr(0))
         Catch ex As Exception
             MsgBox("値の取得に失敗しました。", MsgBoxStyle.Critical, mcst_strProgramName)
         End Try
