@@ -138,13 +138,13 @@ int GetPrivateProfileStringA(const char *app, const char *key, const char *def, 
 int WritePrivateProfileStringA(const char *app, const char *key, const char *value,
                                const char *file)
 {
-    char *text = app && key && value ? slurp(file) : NULL;
+    char *text;
     const char *pos, *start, *s, *cut = NULL, *rest = NULL, *nl;
     size_t n;
     int in = 0, kind, ok;
     FILE *f;
 
-    if (!app || !key || !value || !file || (!text && !(text = calloc(1, 1))))
+    if (!app || !key || !value || !file || (!(text = slurp(file)) && !(text = calloc(1, 1))))
         return 0;
     /* The key's line goes in place of its old line, else after the last line of its section. */
     for (pos = text; *pos;) {
